@@ -1,0 +1,1 @@
+<%@ Application Codebehind="global.asax.vb" Inherits="OpenMapWeb.Global" %>
